@@ -640,14 +640,17 @@ Public Class frmOptions
 
 #Region " Form closing "
     'Hide form when close is clicked
-    Private Sub frmOptions_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        ' Allow clean shutdown if OS is going down
-        If Not (systemShutdown) Then
+    Private Sub frmOptions_Closing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+        ' Allow clean shutdown if OS is going down or the program exits
+        If Not (systemShutdown Or e.CloseReason = CloseReason.ApplicationExitCall) Then
             ' Otherwise cancel close and hide form
             e.Cancel = True
             SetUpdateTabDefaults()
 
             Me.Visible = False
+        Else
+            'Mono touches a minimized form once more after Load, when an exit during Load has disposed it
+            Me.WindowState = FormWindowState.Normal
         End If
     End Sub
 
