@@ -268,6 +268,7 @@ Public Class frmOptions
                     If userResponse = MsgBoxResult.No Then
                         Me.Close()
                         Application.Exit()
+                        Exit Sub
                     Else
                         EventLog.WriteEntry("Prevent Screen Saver", _
                                                 "User accepted voluntary temporary suspension of security practices for a legitimate business reason", _
@@ -365,8 +366,12 @@ Public Class frmOptions
                 End If
 
             Case MENUITEM_HELP_TEXT
-                'launch internet browser and navigate to help URL
-                System.Diagnostics.Process.Start(HELP_URL)
+                'launch internet browser and navigate to help URL (through xdg-open where Mono opens no URL itself)
+                If Environment.OSVersion.Platform = PlatformID.Unix Then
+                    System.Diagnostics.Process.Start("xdg-open", HELP_URL)
+                Else
+                    System.Diagnostics.Process.Start(HELP_URL)
+                End If
         End Select
 
     End Sub
@@ -827,8 +832,12 @@ Public Class frmOptions
     End Sub
 
     Private Sub lnkHelp_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnkHelp.LinkClicked
-        'launch internet browser and navigate to help URL
-        System.Diagnostics.Process.Start(HELP_URL)
+        'launch internet browser and navigate to help URL (through xdg-open where Mono opens no URL itself)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            System.Diagnostics.Process.Start("xdg-open", HELP_URL)
+        Else
+            System.Diagnostics.Process.Start(HELP_URL)
+        End If
     End Sub
 
     Private Sub ShowLicenseForm()

@@ -33,7 +33,13 @@ Friend Module FormDriver
         For i As Integer = 0 To 4
             trayIcons(i) = CallPrivate(form, "GetIcon", "bmpOff" & (i + 1))
         Next
+        form.lblVersion.Text = GetType(frmOptions).Assembly.GetName().Version.ToString()
         Return form
+    End Function
+
+    Friend Function LogEntries() As String()
+        If Not EventLog.Exists("Application") Then Return New String() {}
+        Return New EventLog("Application").Entries.Cast(Of EventLogEntry)().Select(Function(entry) entry.Message).ToArray()
     End Function
 
     Friend Function MenuItem(ByVal form As frmOptions, ByVal text As String) As MenuItem
