@@ -366,12 +366,8 @@ Public Class frmOptions
                 End If
 
             Case MENUITEM_HELP_TEXT
-                'launch internet browser and navigate to help URL (through xdg-open where Mono opens no URL itself)
-                If Environment.OSVersion.Platform = PlatformID.Unix Then
-                    System.Diagnostics.Process.Start("xdg-open", HELP_URL)
-                Else
-                    System.Diagnostics.Process.Start(HELP_URL)
-                End If
+                'launch internet browser and navigate to help URL
+                ShowHelp()
         End Select
 
     End Sub
@@ -832,7 +828,12 @@ Public Class frmOptions
     End Sub
 
     Private Sub lnkHelp_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnkHelp.LinkClicked
-        'launch internet browser and navigate to help URL (through xdg-open where Mono opens no URL itself)
+        'launch internet browser and navigate to help URL
+        ShowHelp()
+    End Sub
+
+    'Mono opens no URL itself: there the help URL goes to xdg-open
+    Private Sub ShowHelp()
         If Environment.OSVersion.Platform = PlatformID.Unix Then
             System.Diagnostics.Process.Start("xdg-open", HELP_URL)
         Else
