@@ -23,12 +23,17 @@ Public Class ExitTests
 
     <Fact>
     Public Sub RefusedStartOffersEnterLicenseKeyThenEnds()
+        Dim message As String = Nothing
         Dim offered As String = Nothing
 
         Assert.True(RunEnds(Function()
-                                AnswerDialog(DialogResult.OK, Sub(box) AnswerDialog(DialogResult.Cancel, Sub(dialog) offered = dialog.Text))
+                                AnswerDialog(DialogResult.OK, Sub(box)
+                                                                  message = PrivateField(box, "msgbox_text").GetValue(box)
+                                                                  AnswerDialog(DialogResult.Cancel, Sub(dialog) offered = dialog.Text)
+                                                              End Sub)
                                 Return New frmOptions
                             End Function))
+        Assert.EndsWith("- Click OK to enter new license key, then restart Prevent Screen Saver", message)
         Assert.Equal("Enter License Key", offered)
     End Sub
 
