@@ -571,6 +571,7 @@ Public Class frmOptions
                     End Select
                 End If
             Next
+            regKey.Close()
         End If
 
         'Check for local user configuration xml file
@@ -717,7 +718,7 @@ Public Class frmOptions
         _splashTimer.Enabled = False
         _splashTimer = Nothing
 
-        _splashScreen.Close()
+        If _splashScreen Is Nothing = False Then _splashScreen.Close()
         _splashScreen = Nothing
 
     End Sub
