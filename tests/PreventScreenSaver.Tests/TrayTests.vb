@@ -123,6 +123,18 @@ Public Class TrayTests
     End Sub
 
     <Fact>
+    Public Sub SplashClosedBeforeItsTimeLetsTheStartGoOn()
+        Dim form As New frmOptions
+        PrivateField(form, "_splashDisplayTime").SetValue(form, 1000)
+        Later(Sub() Application.OpenForms.OfType(Of SplashScreen)().Single().Close())
+
+        CallPrivate(form, "ShowSplashScreen", "Licensed")
+
+        Assert.Empty(Application.OpenForms.OfType(Of SplashScreen)())
+        form.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub EnterLicenseKeyOpensFromTheAboutTab()
         Dim form As frmOptions = StartPastLicenceCheck()
         Dim opened As String = Nothing
