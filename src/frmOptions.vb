@@ -474,7 +474,7 @@ Public Class frmOptions
         currVal = tmrStop.Interval
         entryVal = txtMaxRunTime.Text
 
-        setVal = CType(entryVal, Decimal) * CONVERT_MILLISECTOHOURS
+        setVal = entryVal * CONVERT_MILLISECTOHOURS
 
         Try
 
@@ -494,7 +494,6 @@ Public Class frmOptions
         Dim name As String
         Dim val As Object
         Dim i As Integer
-        Dim skv As New ArrayList
         Dim regKey As RegistryKey
         Dim regKeyValues As String()
 
@@ -685,8 +684,7 @@ Public Class frmOptions
         Try
             Dim current As Process = Process.GetCurrentProcess()
             current.MaxWorkingSet = New IntPtr(maxWorkingSet)
-            Dim current2 As Process = Process.GetCurrentProcess()
-            current2.MinWorkingSet = New IntPtr(minWorkingSet)
+            current.MinWorkingSet = New IntPtr(minWorkingSet)
         Catch ex As Win32Exception
 
             Select Case ex.NativeErrorCode
@@ -808,8 +806,6 @@ Public Class frmOptions
     End Function
 
     Private Sub DownloadUpdate()
-        Dim hClient As Net.WebClient
-
         Try
             'if successful, launch app installer
             System.Diagnostics.Process.Start(_package.InstallerPath)
@@ -817,8 +813,6 @@ Public Class frmOptions
         Catch ex As Exception
             ExceptionManager.Publish(ex)
             Me.lblUpdateNotification.Text = String.Format("An error occurred downloading and saving the new version.{0}{0}Please try again later!", vbCrLf)
-        Finally
-            hClient = Nothing
         End Try
 
     End Sub
