@@ -38,7 +38,7 @@ Public Class frmOptions
     Private Const DEFAULT_MAXTIME As String = "2"
     Private Const UPPERLIMIT_MAXTIME As Int16 = 8
     Private Const LOWERLIMIT_MAXTIME As Int16 = 0
-    Private Const CONVERT_MILLISECTOHOURS As Integer = 1000 * 60 * 60
+    Private Const CONVERT_HOURSTOMILLISEC As Integer = 1000 * 60 * 60
 
     'Support URLs
     Private Const HELP_URL As String = "http://help.vendor.example/AppHelp/showHelp.aspx?PreventScreenSaver"
@@ -474,7 +474,7 @@ Public Class frmOptions
         currVal = tmrStop.Interval
         entryVal = txtMaxRunTime.Text
 
-        setVal = entryVal * CONVERT_MILLISECTOHOURS
+        setVal = entryVal * CONVERT_HOURSTOMILLISEC
 
         Try
 
